@@ -202,20 +202,20 @@ Public Class ScriptSelection
                 ToggleRandomPeds()
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 13 Then
-                Game.Player.Character.Weapons.Give(WeaponHash.CombatPistol, 0, False, True)
+                Game.Player.Character.Weapons.Give(WeaponHash.CombatPistol, 0, True, True)
                 UI.Notify("Combat Pistol Acquired")
-                ' The ammo is set on whatever weapon the player currently has selected.
+                ' The new weapon is put in hand, so the ammo below is set on it.
                 Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
                 [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 14 Then
-                Game.Player.Character.Weapons.Give(WeaponHash.PumpShotgun, 0, False, True)
+                Game.Player.Character.Weapons.Give(WeaponHash.PumpShotgun, 0, True, True)
                 UI.Notify("Pump Shotgun Acquired")
                 Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
                 [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 15 Then
-                Game.Player.Character.Weapons.Give(WeaponHash.AdvancedRifle, 0, False, True)
+                Game.Player.Character.Weapons.Give(WeaponHash.AdvancedRifle, 0, True, True)
                 UI.Notify("Advanced Rifle Acquired")
                 Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
                 [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
