@@ -52,6 +52,12 @@ Public Module Helpers
         host.Press(Keys.NumPad5)
     End Sub
 
+    ''' <summary>Opens the menu and selects the entry, as a user switches a feature.</summary>
+    Public Sub Toggle(host As ScriptHost, entry As Integer)
+        OpenMenu(host)
+        SelectEntry(host, entry)
+    End Sub
+
     Public Function Spawn(model As String, x As Single, y As Single, Optional z As Single = 0) As Ped
         Return World.CreatePed(model, New Vector3(x, y, z))
     End Function

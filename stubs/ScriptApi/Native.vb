@@ -78,8 +78,11 @@ Namespace GTA.Native
             Run(nativeHash, arguments)
         End Sub
 
+        ''' <summary>A native that the stand-in does not carry out gives the type's default value.</summary>
         Public Shared Function [Call](Of T)(nativeHash As Hash, ParamArray arguments As InputArgument()) As T
-            Return CType(Convert.ChangeType(Run(nativeHash, arguments), GetType(T)), T)
+            Dim result = Run(nativeHash, arguments)
+            If result Is Nothing Then Return Nothing
+            Return CType(Convert.ChangeType(result, GetType(T)), T)
         End Function
 
         Private Shared Function Run(nativeHash As Hash, args As InputArgument()) As Object
