@@ -24,7 +24,7 @@ Namespace GTA
 
     Public NotInheritable Class UI
         Public Shared ReadOnly Notices As New List(Of String)
-        ''' <summary>What the last frame drew: each enabled container, then its items.</summary>
+        ''' <summary>What the last frame drew, copied as it was then: each enabled container, then its items.</summary>
         Public Shared ReadOnly Drawn As New List(Of UIElement)
 
         Public Shared Sub Notify(message As String)
@@ -42,6 +42,10 @@ Namespace GTA
         Public Property Enabled As Boolean = True
         Public Property Position As Point
         Public Property Color As Color
+
+        Friend Function Copy() As UIElement
+            Return DirectCast(MemberwiseClone(), UIElement)
+        End Function
     End Class
 
     Public Class UIRectangle
@@ -63,8 +67,8 @@ Namespace GTA
 
         Public Sub Draw(offset As Size)
             If Not Enabled Then Return
-            UI.Drawn.Add(Me)
-            UI.Drawn.AddRange(Items)
+            UI.Drawn.Add(Copy())
+            UI.Drawn.AddRange(Items.Select(Function(item) item.Copy()))
         End Sub
     End Class
 
