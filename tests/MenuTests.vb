@@ -55,9 +55,9 @@ Public Class MenuTests
         OpenMenu(host)
         Dim expected = {Weather.ExtraSunny, Weather.Clear, Weather.Clouds, Weather.Smog, Weather.Foggy, Weather.Overcast, Weather.Raining,
                         Weather.ThunderStorm, Weather.Neutral, Weather.Snowing, Weather.Blizzard, Weather.Snowlight, Weather.Christmas, Weather.ExtraSunny}
-        For Each weather In expected
+        For Each expectedWeather In expected
             SelectEntry(host, 1)
-            Assert.Equal(weather, World.Weather)
+            Assert.Equal(expectedWeather, World.Weather)
         Next
         Assert.Equal("Weather Christmas", UI.Notices(UI.Notices.Count - 2))
     End Sub
