@@ -63,6 +63,22 @@ Public Module Helpers
     End Function
 
     ''' <summary>Peds on foot other than the player; a crashing aircraft's crew is seated.</summary>
+    ''' <summary>A ped, a vehicle, the four wreck props and a bench, which a cleanup keeps.</summary>
+    Public Function Litter() As Prop
+        Spawn("a_m_y_hiker_01", 5, 5)
+        World.CreateVehicle("blista", New Vector3(10, 10, 0))
+        For Each wreck In {"Prop_Rub_CarWreck_14", "Prop_Rub_CarWreck_12", "Prop_Rub_CarWreck_9", "Prop_Rub_CarWreck_3"}
+            World.CreateProp(wreck, New Vector3(4, 4, 0), False, True)
+        Next
+        Return World.CreateProp("prop_bench_01a", New Vector3(3, 3, 0), False, True)
+    End Function
+
+    Public Sub AssertOnlyPlayerAndBenchLeft(bench As Prop)
+        Assert.Equal({Player()}, World.Peds)
+        Assert.Empty(World.Vehicles)
+        Assert.Equal({bench}, World.Props)
+    End Sub
+
     Public Function SpawnedPeds() As Ped()
         Return World.Peds.Where(Function(p) p <> Player() AndAlso Not p.IsInVehicle()).ToArray()
     End Function

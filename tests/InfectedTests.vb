@@ -13,18 +13,11 @@ Public Class InfectedTests
     <Fact>
     Public Sub SwitchingL4lsOffClearsPedsVehiclesAndWrecksAndLightsTheCity()
         Dim host = Armed()
-        Spawn("a_m_y_hiker_01", 5, 5)
-        World.CreateVehicle("blista", New Vector3(10, 10, 0))
-        Dim bench = World.CreateProp("prop_bench_01a", New Vector3(3, 3, 0), False, True)
-        For Each wreck In {"Prop_Rub_CarWreck_14", "Prop_Rub_CarWreck_12", "Prop_Rub_CarWreck_9", "prop_rub_carwreck_3"}
-            World.CreateProp(wreck, New Vector3(4, 4, 0), False, True)
-        Next
+        Dim bench = Litter()
         World.SetBlackout(True)
         host.Press(Keys.O)
         Assert.Equal("Los Santos Infection v1.4 by Belbevik Disabled", UI.Notices.Last())
-        Assert.Equal({Player()}, World.Peds)
-        Assert.Empty(World.Vehicles)
-        Assert.Equal({bench}, World.Props)
+        AssertOnlyPlayerAndBenchLeft(bench)
         Assert.False(World.Blackout)
     End Sub
 

@@ -66,16 +66,9 @@ Public Class MenuTests
     Public Sub QuickCleanupDeletesAllButThePlayerAndTheWreckProps()
         Dim host = Armed()
         OpenMenu(host)
-        Spawn("a_m_y_hiker_01", 5, 5)
-        World.CreateVehicle("blista", New Vector3(10, 10, 0))
-        Dim bench = World.CreateProp("prop_bench_01a", New Vector3(3, 3, 0), False, True)
-        For Each wreck In {"Prop_Rub_CarWreck_14", "Prop_Rub_CarWreck_12", "Prop_Rub_CarWreck_9", "Prop_Rub_CarWreck_3"}
-            World.CreateProp(wreck, New Vector3(4, 4, 0), False, True)
-        Next
+        Dim bench = Litter()
         SelectEntry(host, 2)
-        Assert.Equal({Player()}, World.Peds)
-        Assert.Empty(World.Vehicles)
-        Assert.Equal({bench}, World.Props)
+        AssertOnlyPlayerAndBenchLeft(bench)
         Assert.Equal("Quick Cleanup", UI.Notices.Last())
     End Sub
 

@@ -114,7 +114,8 @@ Namespace GTA.Native
                     Return BitConverter.ToInt32(BitConverter.GetBytes(CUInt(ArgPed(args(0)).Weapons.Current)), 0)
                 Case Hash.SET_PED_AMMO
                     Dim weapons = ArgPed(args(0)).Weapons
-                    If weapons.Ammo.ContainsKey(ArgWeapon(args(1))) Then weapons.Ammo(ArgWeapon(args(1))) = ArgInt(args(2))
+                    Dim weapon = ArgWeapon(args(1))
+                    If weapons.Ammo.ContainsKey(weapon) Then weapons.Ammo(weapon) = ArgInt(args(2))
                 Case Hash.GIVE_WEAPON_COMPONENT_TO_PED
                     Dim components As List(Of WeaponComponentHash) = Nothing
                     If ArgPed(args(0)).Weapons.Components.TryGetValue(ArgWeapon(args(1)), components) Then
