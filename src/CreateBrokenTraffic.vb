@@ -27,7 +27,7 @@ Public Class CreateBrokenTraffic
   End Sub
 
   Private Function Ra(min As Integer, max As Integer) As Integer
-    Dim rnds = New Random()
+    Static rnds As New Random()
     ' Random.Next excludes max, so Ra(1, 20) yields 1 to 19.
     Return rnds.Next(min, max)
   End Function
@@ -177,6 +177,7 @@ Public Class CreateBrokenTraffic
 
           ' Created up to 95 units away and hidden until one of the reveal rules above applies.
           Dim voiture2 = World.CreateVehicle(nb, Game.Player.Character.Position.Around(95))
+          If voiture2 Is Nothing Then Return
           voiture2.IsVisible = False
 
           voiture2.EngineRunning = False
@@ -198,7 +199,7 @@ Public Class CreateBrokenTraffic
             ' finally sits.
             Dim objecttrverser As Prop = World.CreateProp(daborded, voiture2.Position.Around(5), False, True)
 
-            If objecttrverser.Exists AndAlso objecttrverser IsNot Nothing Then
+            If objecttrverser IsNot Nothing AndAlso objecttrverser.Exists Then
               objecttrverser.Heading = Ra(1, 360)
             End If
 
@@ -228,10 +229,10 @@ Public Class CreateBrokenTraffic
             If porte = 0 Then
               [Function].Call(Hash.SET_VEHICLE_UNDRIVEABLE, voiture2, True)
             End If
-            If porte - 1 Then
+            If porte = 1 Then
               [Function].Call(Hash.SET_VEHICLE_UNDRIVEABLE, voiture2, True)
             End If
-            If porte - 2 Then
+            If porte = 2 Then
               [Function].Call(Hash.SET_VEHICLE_UNDRIVEABLE, voiture2, True)
             End If
             If porte = 3 Then

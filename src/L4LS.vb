@@ -45,7 +45,8 @@ Public Class L4LS
     ''' The upper bound is exclusive, as with Random.Next. For example, Ra(1, 700) returns 1 to 699.
     ''' </summary>
     Private Function Ra(min As Integer, max As Integer) As Integer
-        Return New Random().Next(min, max)
+        Static rolls As New Random
+        Return rolls.Next(min, max)
     End Function
 
 #End Region
@@ -188,10 +189,10 @@ Public Class L4LS
                     ' The ped is placed at the player's height, which can leave it in the air or
                     ' inside terrain.
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx, MyPosy, MyPosz))
-                    If CanPed.Exists = True Then
+                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
 
                     End If
-                    If CanPed.Exists AndAlso Not CanPed Is Nothing Then
+                    If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
                         CanPed.IsVisible = False
@@ -234,10 +235,10 @@ Public Class L4LS
                     ' The extra peds are offset from the same base point as the first one, so they
                     ' appear as a small cluster.
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx - 4, MyPosy - 7, MyPosz))
-                    If CanPed.Exists = True Then
+                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
 
                     End If
-                    If CanPed.Exists AndAlso Not CanPed Is Nothing Then
+                    If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
                         CanPed.IsVisible = False
@@ -278,10 +279,10 @@ Public Class L4LS
 
 
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx + 7, MyPosy + 5, MyPosz))
-                    If CanPed.Exists = True Then
+                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
 
                     End If
-                    If CanPed.Exists AndAlso Not CanPed Is Nothing Then
+                    If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
                         CanPed.IsVisible = False
@@ -319,10 +320,10 @@ Public Class L4LS
 
 
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx - 4, MyPosy + 5, MyPosz))
-                    If CanPed.Exists = True Then
+                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
 
                     End If
-                    If CanPed.Exists AndAlso Not CanPed Is Nothing Then
+                    If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
                         CanPed.IsVisible = False
@@ -367,6 +368,7 @@ Public Class L4LS
         If PlaneID = 6 Then PlaneModel = "Maverick"
 
         Dim ZedPlane As Vehicle = World.CreateVehicle(PlaneModel, SpawnPlane)
+        If ZedPlane Is Nothing Then Return
 
         Native.Function.Call(CType(&H3882114BDE571AD4UL, Hash), ZedPlane, True)
         ZedPlane.IsPersistent = True

@@ -30,7 +30,7 @@ Public Class MarinesAndSpecOpsVehicles
     ''' Random.Next excludes max, so the result runs from min to max - 1.
     ''' </summary>
     Private Function Ra(min As Integer, max As Integer) As Integer
-        Dim aa As New Random()
+        Static aa As New Random()
         Return aa.Next(min, max)
     End Function
 
@@ -221,7 +221,7 @@ Public Class MarinesAndSpecOpsVehicles
 
                     Dim random_ped3 = World.CreateRandomPed(vehicle.Position.Around(3))
                     ' CreateRandomPed can fail, so each attacker is set up only if it exists.
-                    If random_ped3.Exists() AndAlso (Not random_ped3 Is Nothing) Then
+                    If (Not random_ped3 Is Nothing) AndAlso random_ped3.Exists() Then
                         Native.Function.Call(Hash.SET_BLOCKING_OF_NON_TEMPORARY_EVENTS, random_ped3, True)
                         zombietraits(random_ped3)
                         ' The attackers must outlive the explosion a few lines below, which
@@ -232,7 +232,7 @@ Public Class MarinesAndSpecOpsVehicles
 
 
                     Dim random_ped4 = World.CreateRandomPed(vehicle.Position.Around(3))
-                    If random_ped4.Exists() AndAlso (Not random_ped4 Is Nothing) Then
+                    If (Not random_ped4 Is Nothing) AndAlso random_ped4.Exists() Then
                         Native.Function.Call(Hash.SET_BLOCKING_OF_NON_TEMPORARY_EVENTS, random_ped4, True)
                         zombietraits(random_ped4)
                         random_ped4.IsExplosionProof() = True
@@ -240,7 +240,7 @@ Public Class MarinesAndSpecOpsVehicles
                     End If
 
                     Dim random_ped5 = World.CreateRandomPed(vehicle.Position.Around(3))
-                    If random_ped5.Exists() AndAlso (Not random_ped5 Is Nothing) Then
+                    If (Not random_ped5 Is Nothing) AndAlso random_ped5.Exists() Then
                         Native.Function.Call(Hash.SET_BLOCKING_OF_NON_TEMPORARY_EVENTS, random_ped5, True)
                         zombietraits(random_ped5)
                         random_ped5.IsExplosionProof() = True
@@ -248,7 +248,7 @@ Public Class MarinesAndSpecOpsVehicles
                     End If
 
                     Dim random_ped6 = World.CreateRandomPed(vehicle.Position.Around(3))
-                    If random_ped6.Exists() AndAlso (Not random_ped6 Is Nothing) Then
+                    If (Not random_ped6 Is Nothing) AndAlso random_ped6.Exists() Then
                         Native.Function.Call(Hash.SET_BLOCKING_OF_NON_TEMPORARY_EVENTS, random_ped6, True)
                         zombietraits(random_ped6)
                         random_ped6.IsExplosionProof() = True
@@ -281,7 +281,7 @@ Public Class MarinesAndSpecOpsVehicles
                     ' A truck spawned within 85 and on screen is removed before the player can see
                     ' it appear. The check uses the raw spawn point, because PlaceOnNextStreet
                     ' runs only later.
-                    If Ops1_.Exists() AndAlso Ops1_ IsNot Nothing _
+                    If Ops1_ IsNot Nothing AndAlso Ops1_.Exists() _
                     AndAlso Ops1_.Position.DistanceTo(GTA.Game.Player.Character.Position) <= 85 _
                     AndAlso Ops1_.IsOnScreen Then
 
@@ -291,7 +291,7 @@ Public Class MarinesAndSpecOpsVehicles
 
                     ' After the delete above Exists is false, so only a truck at 85 or more gets
                     ' its crew.
-                    If Ops1_.Exists() AndAlso Ops1_ IsNot Nothing _
+                    If Ops1_ IsNot Nothing AndAlso Ops1_.Exists() _
                 AndAlso Ops1_.Position.DistanceTo(GTA.Game.Player.Character.Position) >= 85 Then
 
                         SpecOpsVehicles(Ops1_)
@@ -340,7 +340,7 @@ Public Class MarinesAndSpecOpsVehicles
 
                 Dim SOV = World.CreateVehicle(ops, spawns)
 
-                If SOV.Exists() AndAlso SOV IsNot Nothing _
+                If SOV IsNot Nothing AndAlso SOV.Exists() _
          AndAlso SOV.Position.DistanceTo(GTA.Game.Player.Character.Position) <= 85 _
          AndAlso SOV.IsOnScreen Then
                     ' The truck is hidden first so it is not drawn for a frame before the delete
@@ -350,7 +350,7 @@ Public Class MarinesAndSpecOpsVehicles
                     SOV.Delete()
                 End If
 
-                If SOV.Exists() AndAlso SOV IsNot Nothing _
+                If SOV IsNot Nothing AndAlso SOV.Exists() _
         AndAlso SOV.Position.DistanceTo(GTA.Game.Player.Character.Position) >= 85 Then
                     MarineVehicleSpawn(SOV)
                 End If
@@ -473,7 +473,7 @@ Public Class MarinesAndSpecOpsVehicles
 
         Dim hvalkyrie = World.CreateVehicle("Valkyrie", spot)
 
-        If hvalkyrie.Exists() AndAlso hvalkyrie IsNot Nothing Then
+        If hvalkyrie IsNot Nothing AndAlso hvalkyrie.Exists() Then
 
             hvalkyrie.IsPersistent = True
             hvalkyrie.EngineRunning = True

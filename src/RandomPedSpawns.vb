@@ -30,7 +30,7 @@ Public Class RandomPedSpawns
     ''' 64.
     ''' </summary>
     Private Function Ra(ByVal min As Integer, ByVal max As Integer) As Integer
-        Dim r As System.Random = New Random()
+        Static r As System.Random = New Random()
         Return (r.Next(min, max))
     End Function
 
@@ -200,7 +200,7 @@ Public Class RandomPedSpawns
 
                         Dim civEnemy As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
 
-                        If civEnemy.Exists AndAlso Not civEnemy Is Nothing Then
+                        If Not civEnemy Is Nothing AndAlso civEnemy.Exists Then
 
                             ' Kept hidden until setup is finished.
                             civEnemy.IsVisible = False
@@ -303,7 +303,7 @@ Public Class RandomPedSpawns
 
                     Dim CopEnemy As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
 
-                    If CopEnemy.Exists AndAlso Not CopEnemy Is Nothing Then
+                    If Not CopEnemy Is Nothing AndAlso CopEnemy.Exists Then
 
                         CopEnemy.IsVisible = False
 
@@ -330,6 +330,8 @@ Public Class RandomPedSpawns
                             CopEnemy.Health = 175
 
                             Dim playercausedenemy As Integer = World.AddRelationshipGroup("HateUPlayer")
+
+                            CopEnemy.RelationshipGroup = playercausedenemy
 
                             ' The hostile group hates the player's group and the two fixed groups
                             ' in both directions, so either side will start the fight.

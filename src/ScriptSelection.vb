@@ -38,7 +38,7 @@ Public Class ScriptSelection
     ''' Random.Next excludes max, so Ra(0, 5) returns 0 to 4.
     ''' </summary>
     Private Function Ra(min As Integer, max As Integer) As Integer
-        Dim Rndm As New Random
+        Static Rndm As New Random
         Return Rndm.Next(min, max)
     End Function
 
@@ -470,7 +470,7 @@ Public Class ScriptSelection
     Public Sub BodyGuard()
         Dim FriendActor As String
         Dim rand = New Random
-        Dim rani = Ra(0, 9)
+        Dim rani = Ra(0, 10)
         If rani = 0 Then FriendActor = "S_M_Y_XMech_02"
         If rani = 1 Then FriendActor = "S_M_Y_Barman_01"
         If rani = 2 Then FriendActor = "CSB_BallasOG"
@@ -484,7 +484,7 @@ Public Class ScriptSelection
         If rani = 10 Then FriendActor = "S_M_Y_XMech_02"
 
         Dim rand2 = New Random
-        Dim Weapon = Ra(0, 4)
+        Dim Weapon = Ra(0, 5)
         Dim PedsWeapons As Hash
         If Weapon = 0 Then PedsWeapons = &H1B06D571
         If Weapon = 1 Then PedsWeapons = &H83839C4
@@ -525,7 +525,7 @@ Public Class ScriptSelection
             Dim accesory As Integer
             ' Ra(0, 5) gives 0 to 4, so the flashlight is tried on one spawn in five.
             accesory = Ra(0, 5)
-            If accesory = 4 Then
+            If accesory = 4 AndAlso Not c Is Nothing Then
                 Dim playerwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, c)
                 If c.IsAlive Then
                     [Function].Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, c, playerwep, WeaponComponentHash.AtArFlsh)

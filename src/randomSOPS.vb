@@ -28,7 +28,7 @@ Public Class RandomSOPS
     End Sub
 
     Private Function Ra(ByVal min As Integer, ByVal max As Integer) As Integer
-        Dim r As System.Random = New Random()
+        Static r As System.Random = New Random()
         Return (r.Next(min, max))
     End Function
 
@@ -224,9 +224,9 @@ Public Class RandomSOPS
 
                 Script.Wait(10)
 
-                ' Spawns while the nearby count is at most MaxOPS, so with the default of 10 an
-                ' eleventh soldier can appear.
-                If CountPeds >= 0 AndAlso CountPeds <= MaxOPS Then
+                ' Spawns while the nearby count is under MaxOPS, so with the default of 10 no
+                ' eleventh soldier appears.
+                If CountPeds >= 0 AndAlso CountPeds < MaxOPS Then
 
                     Script.Wait(10)
 
@@ -238,7 +238,7 @@ Public Class RandomSOPS
 
                         Dim copEnemy2 As Ped = World.CreatePed(ModelCop, New Vector3(playerposX, playerposY, playerposZ))
 
-                        If copEnemy2.Exists AndAlso Not copEnemy2 Is Nothing Then
+                        If Not copEnemy2 Is Nothing AndAlso copEnemy2.Exists Then
 
                             Native.Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, copEnemy2, -472287501)
 

@@ -65,6 +65,11 @@ Public Class InfectedTests
         Player().Position = New Vector3(0, 0, 5)
         Tick(Of L4LS)(host)
         Assert.Empty(SpawnedPeds())
+
+        host = Armed()
+        World.ModelLoads = Function(model) False
+        Tick(Of L4LS)(host)
+        Assert.Empty(SpawnedPeds())
     End Sub
 
     <Fact>
@@ -105,6 +110,11 @@ Public Class InfectedTests
             Assert.Equal(Infected, zed.RelationshipGroup)
         Next
         Assert.Equal(5, World.Peds.Count)
+
+        host = Armed()
+        World.ModelLoads = Function(model) False
+        host.Scripts.OfType(Of L4LS)().Single().CreateAPlane()
+        Assert.Empty(World.Vehicles)
     End Sub
 
     <Fact>
@@ -169,5 +179,12 @@ Public Class InfectedTests
         Assert.True(loose.IsAlive AndAlso flying.IsAlive)
         Tick(Of MarinesAndSpecOpsVehicles)(host)
         Assert.Equal(4, SpawnedPeds().Length)
+
+        host = Armed()
+        landed = World.CreateVehicle("Shamal", New Vector3(0, 60, 2))
+        World.ModelLoads = Function(model) False
+        Tick(Of MarinesAndSpecOpsVehicles)(host)
+        Assert.Empty(SpawnedPeds())
+        Assert.True(landed.IsDead)
     End Sub
 End Class

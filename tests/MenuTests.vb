@@ -87,6 +87,12 @@ Public Class MenuTests
         SelectEntry(host, 3)
         Assert.Single(SpawnedPeds())
         Assert.Equal({"Body Guard Spawned", "Body Guard Spawned"}, UI.Notices.Skip(1))
+        Player().IsInWater = False
+        World.ModelLoads = Function(model) False
+        For i = 1 To 30
+            SelectEntry(host, 3)
+        Next
+        Assert.Single(SpawnedPeds())
     End Sub
 
     <Fact>

@@ -22,6 +22,7 @@ Public Class SupportTests
         Assert.Equal("FightAgainstHatedTargets", hostile.TaskName)
         Assert.Equal(30.0F, hostile.TaskTarget)
         Assert.True(hostile.AlwaysKeepTask)
+        Assert.Equal(World.AddRelationshipGroup("HateUPlayer"), hostile.RelationshipGroup)
         For Each group In {Player().RelationshipGroup, Infected, Sops}
             AssertBothWays(Relationship.Hate, World.AddRelationshipGroup("HateUPlayer"), group)
         Next
@@ -45,6 +46,11 @@ Public Class SupportTests
             Tick(Of RandomPedSpawns)(host, 640)
             Assert.Empty(SpawnedPeds())
         Next
+        host = Armed()
+        Toggle(host, 12)
+        World.ModelLoads = Function(model) False
+        Tick(Of RandomPedSpawns)(host, 640)
+        Assert.Empty(SpawnedPeds())
     End Sub
 
     <Fact>
@@ -60,11 +66,17 @@ Public Class SupportTests
         AssertBothWays(Relationship.Companion, soldier.RelationshipGroup, Player().RelationshipGroup)
         Assert.Equal("GoTo", soldier.TaskName)
         Assert.InRange(DirectCast(soldier.TaskTarget, Vector3).DistanceTo(Player().Position), 34.9F, 35.1F)
-        For i = 1 To 10
+        For i = 1 To 9
             Spawn("S_M_Y_BLACKOPS_02", 0, 59)
         Next
         Tick(Of RandomSOPS)(host, 300)
-        Assert.Equal(11, SpawnedPeds().Length)
+        Assert.Equal(10, SpawnedPeds().Length)
+
+        host = Armed()
+        Toggle(host, 11)
+        World.ModelLoads = Function(model) False
+        Tick(Of RandomSOPS)(host, 300)
+        Assert.Empty(SpawnedPeds())
     End Sub
 
     <Fact>
@@ -97,6 +109,13 @@ Public Class SupportTests
         Next
         Tick(Of MarinesAndSpecOpsVehicles)(host)
         Assert.Equal(7, World.Vehicles.Count)
+
+        host = Armed()
+        Toggle(host, 9)
+        SelectEntry(host, 8)
+        World.ModelLoads = Function(model) False
+        Tick(Of MarinesAndSpecOpsVehicles)(host)
+        Assert.Empty(World.Vehicles)
     End Sub
 
     <Fact>
@@ -134,6 +153,12 @@ Public Class SupportTests
         Dim sops = World.AddRelationshipGroup("sops")
         AssertBothWays(Relationship.Companion, sops, Player().RelationshipGroup)
         AssertBothWays(Relationship.Hate, sops, Infected)
+
+        host = Armed()
+        Toggle(host, 10)
+        World.ModelLoads = Function(model) False
+        Tick(Of MarinesAndSpecOpsVehicles)(host, 2)
+        Assert.Empty(World.Vehicles)
     End Sub
 
     <Fact>
@@ -165,6 +190,15 @@ Public Class SupportTests
         Tick(Of MarinesAndSpecOpsVehicles)(host)
         Assert.False(close.Exists() OrElse behind.IsVisible OrElse farWreck.Exists())
         Assert.True(nearWreck.Exists() AndAlso farBench.Exists())
+
+        host = Armed()
+        Toggle(host, 6)
+        World.ModelLoads = Function(model) Not model.Name.StartsWith("Prop_")
+        Tick(Of CreateBrokenTraffic)(host)
+        World.ModelLoads = Function(model) False
+        Tick(Of CreateBrokenTraffic)(host)
+        Assert.Empty(World.Props)
+        Assert.Single(World.Vehicles)
     End Sub
 
     <Fact>

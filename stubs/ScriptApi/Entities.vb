@@ -304,13 +304,13 @@ Namespace GTA
 
         Public Function CreatePedOnSeat(seat As VehicleSeat, model As Model) As Ped
             Dim ped = World.CreatePed(model, Position)
-            ped.SetIntoVehicle(Me, seat)
+            If ped IsNot Nothing Then ped.SetIntoVehicle(Me, seat)
             Return ped
         End Function
 
         Public Function CreateRandomPedOnSeat(seat As VehicleSeat) As Ped
             Dim ped = World.CreateRandomPed(Position)
-            ped.SetIntoVehicle(Me, seat)
+            If ped IsNot Nothing Then ped.SetIntoVehicle(Me, seat)
             Return ped
         End Function
 

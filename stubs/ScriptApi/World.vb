@@ -111,6 +111,8 @@ Namespace GTA
         Public Shared VehicleDensity As Single
         Public Shared ParkedVehicleDensity As Single
         Public Shared Property Weather As Weather
+        ''' <summary>Whether a model loads in time; a create call with one that does not gives Nothing.</summary>
+        Public Shared ModelLoads As Func(Of Model, Boolean)
 
         ''' <summary>A fresh world: the player alone, standing on the ground at the origin, at noon.</summary>
         Public Shared Sub Reset()
@@ -132,6 +134,7 @@ Namespace GTA
             VehicleDensity = 1
             ParkedVehicleDensity = 1
             Weather = GTA.Weather.ExtraSunny
+            ModelLoads = Function(model) True
             Game.Player = New Player()
             Dim character As New Ped("player", New Vector3(0, 0, 0))
             character.RelationshipGroup = AddRelationshipGroup("PLAYER")
@@ -158,6 +161,7 @@ Namespace GTA
 
         ''' <summary>What a script creates stays persistent until it is marked as no longer needed.</summary>
         Public Shared Function CreatePed(model As Model, position As Vector3) As Ped
+            If Not ModelLoads(model) Then Return Nothing
             Dim ped As New Ped(model, position) With {.IsPersistent = True}
             Peds.Add(ped)
             Return ped
@@ -168,12 +172,14 @@ Namespace GTA
         End Function
 
         Public Shared Function CreateVehicle(model As Model, position As Vector3) As Vehicle
+            If Not ModelLoads(model) Then Return Nothing
             Dim vehicle As New Vehicle(model, position) With {.IsPersistent = True}
             Vehicles.Add(vehicle)
             Return vehicle
         End Function
 
         Public Shared Function CreateProp(model As Model, position As Vector3, dynamic As Boolean, placeOnGround As Boolean) As Prop
+            If Not ModelLoads(model) Then Return Nothing
             If placeOnGround Then position.Z = GroundHeight
             Dim prop As New Prop(model, position) With {.IsPersistent = True}
             Props.Add(prop)
