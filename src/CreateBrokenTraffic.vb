@@ -80,7 +80,6 @@ Public Class CreateBrokenTraffic
           End If
         Next
 
-        Dim dice = New Random()
         Dim nb As String = Nothing
         Dim vehicule2 As Integer = Ra(1, 20)
         If vehicule2 = 1 Then

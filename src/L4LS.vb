@@ -117,7 +117,6 @@ Public Class L4LS
             ' With 20 allowed and 20 counted, the total can reach 24.
             If ZedOutLoop <= zedpop Then
 
-                Dim rndzombs As New Random
                 ' This yields 0 to 33.
                 Dim rndzomb As Integer = Ra(0, 34)
                 If rndzomb = 0 Then RdZed = "A_M_Y_methhead_01"
@@ -350,7 +349,6 @@ Public Class L4LS
     ''' Plane Spawner Routine
     ''' </summary>
     Sub CreateAPlane()
-        Dim rndzombs As New Random
         ' Spawns 45 m along negative X, within 60 m either way on Y, and 175 m above the player.
         Dim MyPosx As Integer = Game.Player.Character.Position.X - 45
         Dim MyPosy As Integer = Game.Player.Character.Position.Y + Ra(-60, 60)

@@ -66,7 +66,6 @@ Public Class MarinesAndSpecOpsVehicles
             Dim op2 As Integer
             Dim slots As Integer
             Dim rand3 As Integer
-            Dim Mesa3 As String
             Dim rand2 As Single
             Dim ops As String
             Dim maverick = 0
@@ -270,14 +269,12 @@ Public Class MarinesAndSpecOpsVehicles
             slots = maverick + crusader + valkyries
 
             If SOPSvehicles Then
-                Dim rand_gen = New Random()
                 rand3 = Ra(0, 1)
                 ' Each truck brings four men. With MaxOPS at 10, a truck spawns only while 6 or
                 ' fewer are alive, which keeps the total at most 10. The count still includes men
                 ' deleted earlier this tick.
                 If ops1 <= MaxOPS - 4 AndAlso rand3 = 0 AndAlso slots <= 6 Then
-                    Mesa3 = "Mesa3"
-                    Dim Ops1_ = World.CreateVehicle(Mesa3, spawns)
+                    Dim Ops1_ = World.CreateVehicle("Mesa3", spawns)
                     ' A truck spawned within 85 and on screen is removed before the player can see
                     ' it appear. The check uses the raw spawn point, because PlaceOnNextStreet
                     ' runs only later.
@@ -557,7 +554,6 @@ Public Class MarinesAndSpecOpsVehicles
     ''' </summary>
     Public Sub SpecOpsGroups(ped As Ped)
 
-        Dim rand = New Random()
         Dim rand1 As Integer
 
         rand1 = Ra(0, 4)
@@ -618,7 +614,6 @@ Public Class MarinesAndSpecOpsVehicles
     ''' </summary>
     Public Sub Marines(ped As Ped)
 
-        Dim rand = New Random()
         Dim rand1 As Integer
 
         rand1 = Ra(0, 4)

@@ -76,7 +76,6 @@ Public Class RandomPedSpawns
 
                 Script.Wait(10)
 
-                Dim randomMax As Random = New Random
                 Dim maxnumber As Integer = Ra(0, 4)
                 ' Chosen once per tick, so the follower and the hostile ped spawned in the same
                 ' tick carry the same weapon.
@@ -205,7 +204,7 @@ Public Class RandomPedSpawns
                             ' Kept hidden until setup is finished.
                             civEnemy.IsVisible = False
 
-                            Dim newheight As Single = World.GetGroundHeight(civEnemy.Position)
+                            World.GetGroundHeight(civEnemy.Position)
 
                             ' A ped 4 or more units above the ground was placed in the air, so it
                             ' is removed instead of being kept.
@@ -307,7 +306,7 @@ Public Class RandomPedSpawns
 
                         CopEnemy.IsVisible = False
 
-                        Dim newheight As Single = World.GetGroundHeight(CopEnemy.Position)
+                        World.GetGroundHeight(CopEnemy.Position)
 
                         If CopEnemy.Exists AndAlso Not CopEnemy Is Nothing AndAlso CopEnemy.HeightAboveGround >= 4 Then
 

@@ -469,7 +469,6 @@ Public Class ScriptSelection
     ''' </summary>
     Public Sub BodyGuard()
         Dim FriendActor As String
-        Dim rand = New Random
         Dim rani = Ra(0, 10)
         If rani = 0 Then FriendActor = "S_M_Y_XMech_02"
         If rani = 1 Then FriendActor = "S_M_Y_Barman_01"
@@ -483,7 +482,6 @@ Public Class ScriptSelection
         If rani = 9 Then FriendActor = "a_m_m_skater_01"
         If rani = 10 Then FriendActor = "S_M_Y_XMech_02"
 
-        Dim rand2 = New Random
         Dim Weapon = Ra(0, 5)
         Dim PedsWeapons As Hash
         If Weapon = 0 Then PedsWeapons = &H1B06D571
@@ -555,17 +553,13 @@ Public Class ScriptSelection
         Wait(5)
         [Function].Call(Hash.SET_CLOCK_TIME, Hour, Minute, Second)
         Dim message = "Advanced Time To "
-        Dim textzero As String
         ' Minutes are zero-padded and hours are not. For example, 7 and 5 give "Advanced Time To
         ' 7:05", and 14 and 30 give "14:30".
         If Minute <= 9 Then
-            textzero = ":0"
-            UI.Notify(message & Hour & textzero & Minute)
+            UI.Notify(message & Hour & ":0" & Minute)
         End If
-        Dim texnotz As String
         If Minute >= 10 Then
-            texnotz = ":"
-            UI.Notify(message & Hour & texnotz & Minute)
+            UI.Notify(message & Hour & ":" & Minute)
         End If
     End Sub
 

@@ -113,7 +113,6 @@ Public Class RandomSOPS
 
             If SOPS = True Then
 
-                Dim randomMax As Random = New Random
                 Dim maxnumberOPS As Integer = Ra(0, 5)
                 Dim weps As WeaponHash = 0
 
@@ -248,9 +247,9 @@ Public Class RandomSOPS
 
                             copEnemy2.Task.GoTo(Game.Player.Character.Position.Around(35))
 
-                            copEnemy2.MaxHealth = Convert.ToInt32(SpecOPSHealth)
+                            copEnemy2.MaxHealth = SpecOPSHealth
 
-                            copEnemy2.Health = Convert.ToInt32(SpecOPSHealth)
+                            copEnemy2.Health = SpecOPSHealth
 
                             Dim playercausedenemy As Integer = World.AddRelationshipGroup("sops")
 
