@@ -165,8 +165,5 @@ Public Class AggressiveZeds
         End If
 
         son = Not son 'Toggle Script On!
-
-        If son Then
-        End If
     End Sub
 End Class

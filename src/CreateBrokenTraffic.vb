@@ -327,8 +327,6 @@ Public Class CreateBrokenTraffic
     If e.KeyCode = scripton Then
       ' Each press flips the state. Spawning still depends on okspawn.
       son = Not son
-      If son = True Then
-      End If
     End If
   End Sub
 

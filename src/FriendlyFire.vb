@@ -34,12 +34,6 @@ Public Class FriendlyFire
 
                     Soldierkiller = 0
 
-                    If Soldierkiller > 0 Then
-
-                        Soldierkiller = 0
-
-                    End If
-
                 End If
 
                 Dim pedss() As Ped = World.GetAllPeds()

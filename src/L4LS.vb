@@ -188,9 +188,6 @@ Public Class L4LS
                     ' The ped is placed at the player's height, which can leave it in the air or
                     ' inside terrain.
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx, MyPosy, MyPosz))
-                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
-
-                    End If
                     If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
@@ -234,9 +231,6 @@ Public Class L4LS
                     ' The extra peds are offset from the same base point as the first one, so they
                     ' appear as a small cluster.
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx - 4, MyPosy - 7, MyPosz))
-                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
-
-                    End If
                     If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
@@ -278,9 +272,6 @@ Public Class L4LS
 
 
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx + 7, MyPosy + 5, MyPosz))
-                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
-
-                    End If
                     If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 
@@ -319,9 +310,6 @@ Public Class L4LS
 
 
                     CanPed = World.CreatePed(RdZed, New Vector3(MyPosx - 4, MyPosy + 5, MyPosz))
-                    If CanPed IsNot Nothing AndAlso CanPed.Exists = True Then
-
-                    End If
                     If Not CanPed Is Nothing AndAlso CanPed.Exists Then
 
 

@@ -366,11 +366,6 @@ Public Class RandomPedSpawns
     Private Sub ScriptOn_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = scripton Then
             son = Not son
-            If son = True Then
-
-            Else
-
-            End If
         End If
     End Sub
 
