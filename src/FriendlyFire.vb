@@ -48,32 +48,32 @@ Public Class FriendlyFire
 
                         Dim relgrp As Integer
                         Dim relgrp2 As Integer
-                        Dim one3 As Integer
-                        Dim one4 As Integer
-                        Dim one As Integer
-                        Dim two As Integer
+                        Dim hitops1 As Integer
+                        Dim hitops2 As Integer
+                        Dim hostileops1 As Integer
+                        Dim hostileops2 As Integer
 
                         If ped.Exists AndAlso Not ped Is Nothing AndAlso ped.Model = "S_M_Y_BLACKOPS_01" AndAlso ped.HasBeenDamagedBy(Game.Player.Character) Then
 
-                            one3 = 1
+                            hitops1 = 1
 
                         Else
 
-                            one3 = 0
+                            hitops1 = 0
 
                         End If
 
                         If ped.Model = "S_M_Y_BLACKOPS_02" AndAlso ped.HasBeenDamagedBy(Game.Player.Character) Then
 
-                            one4 = 1
+                            hitops2 = 1
 
                         Else
 
-                            one4 = 0
+                            hitops2 = 0
 
                         End If
 
-                        If one3 = 1 OrElse one4 = 1 Then
+                        If hitops1 = 1 OrElse hitops2 = 1 Then
 
                             Soldierkiller = Soldierkiller + 1
 
@@ -85,25 +85,25 @@ Public Class FriendlyFire
                         ' hostile, not only the one that was hit.
                         If ped.Exists AndAlso Not ped Is Nothing AndAlso ped.Model = "S_M_Y_BLACKOPS_01" AndAlso Soldierkiller >= 1 Then
 
-                            one = 1
+                            hostileops1 = 1
 
                         Else
 
-                            one = 0
+                            hostileops1 = 0
 
                         End If
 
                         If ped.Model = "S_M_Y_BLACKOPS_02" AndAlso Soldierkiller >= 1 Then
 
-                            two = 1
+                            hostileops2 = 1
 
                         Else
 
-                            two = 0
+                            hostileops2 = 0
 
                         End If
 
-                        If one = 1 OrElse two = 1 Then
+                        If hostileops1 = 1 OrElse hostileops2 = 1 Then
 
                             relgrp = World.AddRelationshipGroup("HateUplayer")
 

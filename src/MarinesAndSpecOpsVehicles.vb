@@ -68,9 +68,9 @@ Public Class MarinesAndSpecOpsVehicles
             Dim rand3 As Integer
             Dim rand2 As Single
             Dim ops As String
-            Dim maverick = 0
+            Dim mesas = 0
             Dim spawns As Vector3
-            Dim crusader = 0
+            Dim marinetrucks = 0
 
             ' The whole tick, cleanup included, is skipped while the player is in water, in a boat
             ' or in an aircraft.
@@ -170,19 +170,18 @@ Public Class MarinesAndSpecOpsVehicles
                 If vehicle.Exists() _
                 AndAlso (Not vehicle Is Nothing) _
                 AndAlso vehicle.Model = "Mesa3" Then
-                    ' This counter tallies Mesa3 trucks, not Maverick aircraft.
-                    maverick += 1
+                    mesas += 1
                 End If
 
                 If vehicle.Exists() _
                 AndAlso (Not vehicle Is Nothing) _
                 AndAlso vehicle.Model = "Barracks" Then                    'Marine Vehicle
-                    crusader += 1
+                    marinetrucks += 1
                 End If
                 If vehicle.Exists() _
                 AndAlso (Not vehicle Is Nothing) _
                 AndAlso vehicle.Model = "Crusader" Then                    'Marine Vehicle
-                    crusader += 1
+                    marinetrucks += 1
                 End If
 
 
@@ -266,7 +265,7 @@ Public Class MarinesAndSpecOpsVehicles
 
             ' All trucks and Valkyries share one cap. For example, 4 Mesa3 + 2 Barracks + 1
             ' Valkyrie = 7 is over the limit of 6, so neither truck type spawns this tick.
-            slots = maverick + crusader + valkyries
+            slots = mesas + marinetrucks + valkyries
 
             If SOPSvehicles Then
                 rand3 = Ra(0, 1)
@@ -506,17 +505,17 @@ Public Class MarinesAndSpecOpsVehicles
                 Native.Function.Call(Hash.SET_PED_SHOOT_RATE, ped, 999)
                 ped.Task.FightAgainstHatedTargets(40)
 
-                FC(ped)
+                HeliGunner(ped)
 
                 ped = hvalkyrie.GetPedOnSeat(VehicleSeat.LeftRear)
                 Native.Function.Call(Hash.SET_PED_SHOOT_RATE, ped, 999)
                 ped.Task.FightAgainstHatedTargets(40)
-                FC(ped)
+                HeliGunner(ped)
 
                 ped = hvalkyrie.GetPedOnSeat(VehicleSeat.Passenger)
                 Native.Function.Call(Hash.SET_PED_SHOOT_RATE, ped, 999)
                 ped.Task.FightAgainstHatedTargets(40)
-                FC(ped)
+                HeliGunner(ped)
 
             End If
 
@@ -527,7 +526,7 @@ Public Class MarinesAndSpecOpsVehicles
     ''' Arms a helicopter gunner with an MG and makes them a companion of the player and an enemy of
     ''' the attackers.
     ''' </summary>
-    Public Sub FC(ped As Ped)
+    Public Sub HeliGunner(ped As Ped)
 
         If ped.Exists() AndAlso ped IsNot Nothing Then
 
@@ -594,14 +593,14 @@ Public Class MarinesAndSpecOpsVehicles
 
             ' One chance in four of adding two components to the selected weapon.
             If rand3 = 3 Then
-                Dim rand2 = Native.Function.Call(Of Integer)(Hash.GET_SELECTED_PED_WEAPON, ped)
+                Dim heldweapon = Native.Function.Call(Of Integer)(Hash.GET_SELECTED_PED_WEAPON, ped)
                 If ped.IsAlive Then
 
-                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, rand2, 2076495324)
+                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, heldweapon, 2076495324)
                 End If
                 If ped.IsAlive Then
 
-                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, rand2, 899381934)
+                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, heldweapon, 899381934)
                 End If
             End If
         End If
@@ -657,14 +656,14 @@ Public Class MarinesAndSpecOpsVehicles
 
             ' One chance in four of adding two components to the selected weapon.
             If rand3 = 2 Then
-                Dim rand2 = Native.Function.Call(Of Integer)(Hash.GET_SELECTED_PED_WEAPON, ped)
+                Dim heldweapon = Native.Function.Call(Of Integer)(Hash.GET_SELECTED_PED_WEAPON, ped)
                 If ped.IsAlive Then
 
-                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, rand2, 2076495324)
+                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, heldweapon, 2076495324)
                 End If
                 If ped.IsAlive Then
 
-                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, rand2, 899381934)
+                    Native.Function.Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, ped, heldweapon, 899381934)
                 End If
             End If
 

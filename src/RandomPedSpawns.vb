@@ -40,7 +40,7 @@ Public Class RandomPedSpawns
 
             If randompeds = True Then
 
-                Dim countcian As Single
+                Dim groupedpeds As Single
                 Dim countwant As Single
                 Dim WorldPeds() As Ped = World.GetAllPeds()
 
@@ -53,7 +53,7 @@ Public Class RandomPedSpawns
                         ' follower spawns below.
                         If ped.Exists AndAlso Not ped Is Nothing AndAlso ped.IsInGroup AndAlso Not ped.Equals(Game.Player.Character) Then
 
-                            countcian = countcian + 1
+                            groupedpeds = groupedpeds + 1
 
                         End If
                     End If
@@ -187,7 +187,7 @@ Public Class RandomPedSpawns
 
                 ' Followers spawn only while at most 3 grouped peds exist. At a count of 3 one
                 ' more can still be added.
-                If countcian <= 3 Then
+                If groupedpeds <= 3 Then
 
                     ' At 1 in 64 per 2121 ms tick, a follower appears about every 136 seconds on
                     ' average while under the cap.
@@ -197,22 +197,22 @@ Public Class RandomPedSpawns
                     ' vehicle.
                     If Cspawn = 42 AndAlso Not Game.Player.Character.IsInWater AndAlso Not Game.Player.Character.IsInBoat AndAlso Not Game.Player.Character.IsInFlyingVehicle Then
 
-                        Dim civEnemy As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
+                        Dim follower As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
 
-                        If Not civEnemy Is Nothing AndAlso civEnemy.Exists Then
+                        If Not follower Is Nothing AndAlso follower.Exists Then
 
                             ' Kept hidden until setup is finished.
-                            civEnemy.IsVisible = False
+                            follower.IsVisible = False
 
-                            World.GetGroundHeight(civEnemy.Position)
+                            World.GetGroundHeight(follower.Position)
 
                             ' A ped 4 or more units above the ground was placed in the air, so it
                             ' is removed instead of being kept.
-                            If civEnemy.Exists AndAlso Not civEnemy Is Nothing AndAlso civEnemy.HeightAboveGround >= 4 Then
+                            If follower.Exists AndAlso Not follower Is Nothing AndAlso follower.HeightAboveGround >= 4 Then
 
-                                civEnemy.MarkAsNoLongerNeeded()
+                                follower.MarkAsNoLongerNeeded()
 
-                                civEnemy.Delete()
+                                follower.Delete()
 
                             Else
 
@@ -221,41 +221,41 @@ Public Class RandomPedSpawns
                                 ' player's relationship group keeps it friendly.
                                 Dim rGroup As Integer = Native.Function.Call(Of Integer)(Hash.GET_PLAYER_GROUP, Game.Player.Handle)
 
-                                Native.Function.Call(Hash.SET_PED_AS_GROUP_MEMBER, civEnemy.Handle, rGroup)
+                                Native.Function.Call(Hash.SET_PED_AS_GROUP_MEMBER, follower.Handle, rGroup)
 
-                                civEnemy.RelationshipGroup = Game.Player.Character.RelationshipGroup
+                                follower.RelationshipGroup = Game.Player.Character.RelationshipGroup
 
                                 Native.Function.Call(Hash.SET_PED_AS_GROUP_LEADER, Game.Player.Character, rGroup)
 
                                 Native.Function.Call(Hash.SET_GROUP_SEPARATION_RANGE, rGroup, 60.0F)
 
-                                civEnemy.Weapons.Give(weps, 2000, True, True)
+                                follower.Weapons.Give(weps, 2000, True, True)
 
-                                Native.Function.Call(CType(12223926206249021672UL, Hash), civEnemy, True)
+                                Native.Function.Call(CType(12223926206249021672UL, Hash), follower, True)
 
-                                civEnemy.Accuracy = 90
+                                follower.Accuracy = 90
 
-                                civEnemy.IsVisible = True
+                                follower.IsVisible = True
 
-                                civEnemy.MaxHealth = 125
+                                follower.MaxHealth = 125
 
-                                civEnemy.Health = 125
+                                follower.Health = 125
 
                                 If randomTask = 0 Then
 
-                                    civEnemy.Task.FightAgainstHatedTargets(20)
+                                    follower.Task.FightAgainstHatedTargets(20)
 
                                 End If
 
                                 If randomTask = 1 Then
 
-                                    civEnemy.Task.GoTo(Game.Player.Character.Position.Around(10))
+                                    follower.Task.GoTo(Game.Player.Character.Position.Around(10))
 
                                 End If
 
                                 If randomTask = 2 Then
 
-                                    civEnemy.Task.GuardCurrentPosition()
+                                    follower.Task.GuardCurrentPosition()
 
                                 End If
 
@@ -268,17 +268,17 @@ Public Class RandomPedSpawns
                                 ' Only 1 in 8 followers get the two calls below.
                                 If randomCom = 7 Then
 
-                                    Dim randomPedgrp As Integer = Native.Function.Call(Of Integer)(CType(751455270629331523UL, Hash), civEnemy)
+                                    Dim randomPedgrp As Integer = Native.Function.Call(Of Integer)(CType(751455270629331523UL, Hash), follower)
 
-                                    If civEnemy.IsAlive Then
+                                    If follower.IsAlive Then
 
-                                        Native.Function.Call(CType(15665442664280656825UL, Hash), civEnemy, randomPedgrp, 2076495324)
+                                        Native.Function.Call(CType(15665442664280656825UL, Hash), follower, randomPedgrp, 2076495324)
 
                                     End If
 
-                                    If civEnemy.IsAlive Then
+                                    If follower.IsAlive Then
 
-                                        Native.Function.Call(CType(15665442664280656825UL, Hash), civEnemy, randomPedgrp, 899381934)
+                                        Native.Function.Call(CType(15665442664280656825UL, Hash), follower, randomPedgrp, 899381934)
 
                                     End If
 
@@ -300,37 +300,37 @@ Public Class RandomPedSpawns
 
                 If aicop = 19 AndAlso Not Game.Player.Character.IsInWater AndAlso Not Game.Player.Character.IsInBoat AndAlso Not Game.Player.Character.IsInFlyingVehicle Then
 
-                    Dim CopEnemy As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
+                    Dim hostile As Ped = World.CreateRandomPed(New Vector3(playerposX, playerposY, playerposZ))
 
-                    If Not CopEnemy Is Nothing AndAlso CopEnemy.Exists Then
+                    If Not hostile Is Nothing AndAlso hostile.Exists Then
 
-                        CopEnemy.IsVisible = False
+                        hostile.IsVisible = False
 
-                        World.GetGroundHeight(CopEnemy.Position)
+                        World.GetGroundHeight(hostile.Position)
 
-                        If CopEnemy.Exists AndAlso Not CopEnemy Is Nothing AndAlso CopEnemy.HeightAboveGround >= 4 Then
+                        If hostile.Exists AndAlso Not hostile Is Nothing AndAlso hostile.HeightAboveGround >= 4 Then
 
-                            CopEnemy.MarkAsNoLongerNeeded()
+                            hostile.MarkAsNoLongerNeeded()
 
-                            CopEnemy.Delete()
+                            hostile.Delete()
 
                         Else
 
-                            CopEnemy.IsEnemy = True
+                            hostile.IsEnemy = True
 
-                            CopEnemy.Weapons.Give(weps, 2000, True, True)
+                            hostile.Weapons.Give(weps, 2000, True, True)
 
-                            CopEnemy.Accuracy = 90
+                            hostile.Accuracy = 90
 
-                            CopEnemy.IsVisible = True
+                            hostile.IsVisible = True
 
-                            CopEnemy.MaxHealth = 175
+                            hostile.MaxHealth = 175
 
-                            CopEnemy.Health = 175
+                            hostile.Health = 175
 
                             Dim playercausedenemy As Integer = World.AddRelationshipGroup("HateUPlayer")
 
-                            CopEnemy.RelationshipGroup = playercausedenemy
+                            hostile.RelationshipGroup = playercausedenemy
 
                             ' The hostile group hates the player's group and the two fixed groups
                             ' in both directions, so either side will start the fight.
@@ -346,10 +346,10 @@ Public Class RandomPedSpawns
 
                             World.SetRelationshipBetweenGroups(Relationship.Hate, -472287501, playercausedenemy)
 
-                            CopEnemy.Task.FightAgainstHatedTargets(30)
+                            hostile.Task.FightAgainstHatedTargets(30)
 
                             ' Keeps the fight task from being dropped when game events occur.
-                            CopEnemy.AlwaysKeepTask = True
+                            hostile.AlwaysKeepTask = True
 
                         End If
 

@@ -205,20 +205,20 @@ Public Class ScriptSelection
                 Game.Player.Character.Weapons.Give(WeaponHash.CombatPistol, 0, True, True)
                 UI.Notify("Combat Pistol Acquired")
                 ' The new weapon is put in hand, so the ammo below is set on it.
-                Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
-                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
+                Dim playerwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
+                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, playerwep, 100)
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 14 Then
                 Game.Player.Character.Weapons.Give(WeaponHash.PumpShotgun, 0, True, True)
                 UI.Notify("Pump Shotgun Acquired")
-                Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
-                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
+                Dim playerwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
+                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, playerwep, 100)
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 15 Then
                 Game.Player.Character.Weapons.Give(WeaponHash.AdvancedRifle, 0, True, True)
                 UI.Notify("Advanced Rifle Acquired")
-                Dim ped As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
-                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, ped, 100)
+                Dim playerwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, Game.Player.Character)
+                [Function].Call(Hash.SET_PED_AMMO, Game.Player.Character, playerwep, 100)
             End If
             If Game.IsKeyPressed(togenter) AndAlso menu_selected = 16 Then
 
@@ -494,43 +494,43 @@ Public Class ScriptSelection
         ' notice at the end is still shown.
         If Game.Player.Character.IsInWater = False AndAlso Game.Player.Character.IsInBoat = False AndAlso Game.Player.Character.IsInFlyingVehicle = False Then
             ' Position.Around(8.0F) picks a spot about 8 units from the player.
-            Dim c As Ped = World.CreateRandomPed(Game.Player.Character.Position.Around(8.0F))
-            If Not c Is Nothing Then
-                If c.Exists AndAlso Not c Is Nothing Then
+            Dim guard As Ped = World.CreateRandomPed(Game.Player.Character.Position.Around(8.0F))
+            If Not guard Is Nothing Then
+                If guard.Exists AndAlso Not guard Is Nothing Then
                     [Function].Call(Hash.SET_PED_AS_GROUP_MEMBER, Game.Player.Character, True, True)
                     ' The group index comes from the player, so the new ped joins the player's own
                     ' group and the player leads it.
                     Dim intPlayerGroupIndex As Integer = [Function].Call(Of Integer)(Hash.GET_PLAYER_GROUP, Game.Player.Handle)
-                    [Function].Call(Hash.SET_PED_AS_GROUP_MEMBER, c.Handle, intPlayerGroupIndex)
+                    [Function].Call(Hash.SET_PED_AS_GROUP_MEMBER, guard.Handle, intPlayerGroupIndex)
 
-                    c.RelationshipGroup = Game.Player.Character.RelationshipGroup
+                    guard.RelationshipGroup = Game.Player.Character.RelationshipGroup
                     [Function].Call(Hash.SET_PED_AS_GROUP_LEADER, Game.Player.Character, intPlayerGroupIndex)
 
                     ' This sets the group separation range to 60.
                     [Function].Call(Hash.SET_GROUP_SEPARATION_RANGE, intPlayerGroupIndex, 60.0F)
 
 
-                    c.Weapons.Give(PedsWeapons, 2000, True, True)
+                    guard.Weapons.Give(PedsWeapons, 2000, True, True)
 
                     ' MaxHealth is raised first so that the Health set next is not above the
                     ' maximum. With the default of 125, both values are 125.
-                    c.MaxHealth = BGHealth
-                    c.Health = BGHealth
-                    c.Accuracy = 90
+                    guard.MaxHealth = BGHealth
+                    guard.Health = BGHealth
+                    guard.Accuracy = 90
                 End If
             End If
 
             Dim accesory As Integer
             ' Ra(0, 5) gives 0 to 4, so the flashlight is tried on one spawn in five.
             accesory = Ra(0, 5)
-            If accesory = 4 AndAlso Not c Is Nothing Then
-                Dim playerwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, c)
-                If c.IsAlive Then
-                    [Function].Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, c, playerwep, WeaponComponentHash.AtArFlsh)
+            If accesory = 4 AndAlso Not guard Is Nothing Then
+                Dim guardwep As Int32 = [Function].Call(Of Int32)(Hash.GET_SELECTED_PED_WEAPON, guard)
+                If guard.IsAlive Then
+                    [Function].Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, guard, guardwep, WeaponComponentHash.AtArFlsh)
 
                 End If
-                If c.IsAlive Then
-                    [Function].Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, c, playerwep, WeaponComponentHash.AtPiFlsh)
+                If guard.IsAlive Then
+                    [Function].Call(Hash.GIVE_WEAPON_COMPONENT_TO_PED, guard, guardwep, WeaponComponentHash.AtPiFlsh)
 
                 End If
             End If

@@ -38,7 +38,7 @@ Public Class RandomSOPS
             ' stop new spawns.
             Dim Peds() As Ped = World.GetNearbyPeds(Game.Player.Character.Position, 60.0F)
             Dim CountPeds As Single
-            Dim ModelCop As String
+            Dim soldiermodel As String
 
             ' Both loops add to one total, one loop per soldier model.
             For Each ped As Ped In Peds
@@ -77,37 +77,37 @@ Public Class RandomSOPS
 
             If maxnumber = 0 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_01"
+                soldiermodel = "S_M_Y_BLACKOPS_01"
 
             End If
 
             If maxnumber = 1 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_02"
+                soldiermodel = "S_M_Y_BLACKOPS_02"
 
             End If
 
             If maxnumber = 2 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_01"
+                soldiermodel = "S_M_Y_BLACKOPS_01"
 
             End If
 
             If maxnumber = 3 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_02"
+                soldiermodel = "S_M_Y_BLACKOPS_02"
 
             End If
 
             If maxnumber = 4 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_01"
+                soldiermodel = "S_M_Y_BLACKOPS_01"
 
             End If
 
             If maxnumber = 5 Then
 
-                ModelCop = "S_M_Y_BLACKOPS_02"
+                soldiermodel = "S_M_Y_BLACKOPS_02"
 
             End If
 
@@ -235,32 +235,32 @@ Public Class RandomSOPS
 
                     If copspawn = 9 AndAlso Not Game.Player.Character.IsInWater AndAlso Not Game.Player.Character.IsInBoat AndAlso Not Game.Player.Character.IsInFlyingVehicle Then
 
-                        Dim copEnemy2 As Ped = World.CreatePed(ModelCop, New Vector3(playerposX, playerposY, playerposZ))
+                        Dim soldier As Ped = World.CreatePed(soldiermodel, New Vector3(playerposX, playerposY, playerposZ))
 
-                        If Not copEnemy2 Is Nothing AndAlso copEnemy2.Exists Then
+                        If Not soldier Is Nothing AndAlso soldier.Exists Then
 
-                            Native.Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, copEnemy2, -472287501)
+                            Native.Function.Call(Hash.SET_PED_RELATIONSHIP_GROUP_HASH, soldier, -472287501)
 
-                            copEnemy2.Weapons.Give(weps, 2000, True, True)
+                            soldier.Weapons.Give(weps, 2000, True, True)
 
-                            copEnemy2.CanSwitchWeapons = True
+                            soldier.CanSwitchWeapons = True
 
-                            copEnemy2.Task.GoTo(Game.Player.Character.Position.Around(35))
+                            soldier.Task.GoTo(Game.Player.Character.Position.Around(35))
 
-                            copEnemy2.MaxHealth = SpecOPSHealth
+                            soldier.MaxHealth = SpecOPSHealth
 
-                            copEnemy2.Health = SpecOPSHealth
+                            soldier.Health = SpecOPSHealth
 
-                            Dim playercausedenemy As Integer = World.AddRelationshipGroup("sops")
+                            Dim sopsgroup As Integer = World.AddRelationshipGroup("sops")
 
-                            copEnemy2.RelationshipGroup = playercausedenemy
+                            soldier.RelationshipGroup = sopsgroup
 
                             ' Companion in both directions keeps the soldiers and the player's
                             ' side from attacking each other until FriendlyFire moves them to a
                             ' hostile group.
-                            World.SetRelationshipBetweenGroups(Relationship.Companion, playercausedenemy, Game.Player.Character.RelationshipGroup)
+                            World.SetRelationshipBetweenGroups(Relationship.Companion, sopsgroup, Game.Player.Character.RelationshipGroup)
 
-                            World.SetRelationshipBetweenGroups(Relationship.Companion, Game.Player.Character.RelationshipGroup, playercausedenemy)
+                            World.SetRelationshipBetweenGroups(Relationship.Companion, Game.Player.Character.RelationshipGroup, sopsgroup)
 
                             Dim randomstuff As Integer = Ra(0, 5)
 
@@ -268,17 +268,17 @@ Public Class RandomSOPS
                             ' before each one.
                             If randomstuff = 4 Then
 
-                                Dim randomTestperson5 As Integer = Native.Function.Call(Of Integer)(CType(751455270629331523UL, Hash), copEnemy2)
+                                Dim randomTestperson5 As Integer = Native.Function.Call(Of Integer)(CType(751455270629331523UL, Hash), soldier)
 
-                                If copEnemy2.IsAlive Then
+                                If soldier.IsAlive Then
 
-                                    Native.Function.Call(CType(15665442664280656825UL, Hash), copEnemy2, randomTestperson5, 2076495324)
+                                    Native.Function.Call(CType(15665442664280656825UL, Hash), soldier, randomTestperson5, 2076495324)
 
                                 End If
 
-                                If copEnemy2.IsAlive Then
+                                If soldier.IsAlive Then
 
-                                    Native.Function.Call(CType(15665442664280656825UL, Hash), copEnemy2, randomTestperson5, 899381934)
+                                    Native.Function.Call(CType(15665442664280656825UL, Hash), soldier, randomTestperson5, 899381934)
 
                                 End If
 
